@@ -6,6 +6,7 @@
 #include <stdint.h>
 
 typedef struct { int x, y, width, height; } GpRect;
+/* libgdiplus fills fields of its own past the public ones. */
 typedef struct { unsigned width, height; int stride, format; void *scan0; void *rest[16]; } BitmapData;
 int GdipCreateBitmapFromScan0(int, int, int, int, void *, void **);
 int GdipBitmapLockBits(void *, const GpRect *, unsigned, int, BitmapData *);
@@ -24,11 +25,14 @@ static Display *Open(void)
     return display;
 }
 
+/* Form1 never releases a DC, and each one is used only within one capture, so slots are reused
+   in turn. */
 static intptr_t NewDC(Drawable drawable)
 {
-    dcs[dcCount].drawable = drawable;
-    dcs[dcCount].selected = NULL;
-    return ++dcCount;
+    int slot = dcCount++ % 64;
+    dcs[slot].drawable = drawable;
+    dcs[slot].selected = NULL;
+    return slot + 1;
 }
 
 Window GetDesktopWindow(void) { return DefaultRootWindow(Open()); }
