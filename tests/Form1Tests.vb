@@ -47,9 +47,8 @@ Public Class Form1Tests
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
         Using run = Process.Start(info)
-            Dim output = run.StandardOutput.ReadToEnd()
-            run.WaitForExit()
-            Return output
+            Assert.True(run.WaitForExit(15000), "xdotool " & arguments)
+            Return run.StandardOutput.ReadToEnd()
         End Using
     End Function
 
