@@ -41,6 +41,11 @@ Public Class Form1
     'copy your screen
     Public Declare Auto Function BitBlt Lib "gdi32.dll" (ByVal hObject As IntPtr, ByVal nXDest As Integer, ByVal nYDest As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer, ByVal hObjectSource As IntPtr, ByVal nXSrc As Integer, ByVal nYSrc As Integer, ByVal dwRop As Int32) As IntPtr
 
+    'release the screen's device context, and delete the compatible DC and bitmap
+    Public Declare Auto Function ReleaseDC Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal hDC As IntPtr) As Integer
+    Public Declare Auto Function DeleteDC Lib "gdi32.dll" (ByVal hDC As IntPtr) As Boolean
+    Public Declare Auto Function DeleteObject Lib "gdi32.dll" (ByVal hObject As IntPtr) As Boolean
+
     Private Declare Function GetSystemMetrics Lib "user32.dll" (ByVal Which As Integer) As Integer
     Private Declare Function SetWindowPos Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal hWndIntertAfter As IntPtr, ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal uFlags As Integer) As Boolean
     Private Declare Function GetDeviceCaps Lib "gdi32" (ByVal hdc As Integer, ByVal nIndex As Integer) As Integer
@@ -139,7 +144,12 @@ Public Class Form1
         'select the old bitmap back into the temp DC
         SelectObject(TempDC, TempBMP)
 
-        Return System.Drawing.Image.FromHbitmap(ScreenBMP)
+        GetScreenShot = System.Drawing.Image.FromHbitmap(ScreenBMP)
+
+        'FromHbitmap makes a copy, so the bitmap and both DCs are freed
+        DeleteObject(ScreenBMP)
+        DeleteDC(TempDC)
+        ReleaseDC(Desktop, WinDC)
 
     End Function
 
@@ -153,6 +163,7 @@ Public Class Form1
         ' Hiding alone is not enough; the pause gives the windows behind this form time to repaint
         ' so it does not appear in the capture.
         System.Threading.Thread.Sleep(500)
+        If Me.PictureBox1.Image IsNot Nothing Then Me.PictureBox1.Image.Dispose()
         Me.PictureBox1.Image = GetScreenShot()
         Me.Show()
         Me.FullScreen()
@@ -202,6 +213,7 @@ Public Class Form1
             g = Graphics.FromImage(bmp) 'Get Graphics-object from Bitmap
             'Cut region from picture and draw it to Graphics
             g.DrawImage(img, 0, 0, cropThis, GraphicsUnit.Pixel)
+            g.Dispose()
 
             Dim Result As DialogResult
             Result = save.ShowDialog 'Get choice from user
@@ -214,6 +226,9 @@ Public Class Form1
             bmp.Dispose()
             GC.Collect()
         End If
+        ' Cleared so that a right click in a later capture, which sets no size, saves nothing.
+        cropWidth = 0
+        cropHeight = 0
         NormalScreen()
     End Sub
 
@@ -255,7 +270,9 @@ Public Class Form1
                     cropWidth = nw - cx
                     cropHeight = nh - d
 
-                    PictureBox1.CreateGraphics.DrawRectangle(cropPen, cx, d, cropWidth, cropHeight)
+                    Using g As Graphics = PictureBox1.CreateGraphics
+                        g.DrawRectangle(cropPen, cx, d, cropWidth, cropHeight)
+                    End Using
 
                     GC.Collect()
                 End If
@@ -272,7 +289,9 @@ Public Class Form1
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Me.Hide()
         System.Threading.Thread.Sleep(500)
-        Dim bmp As New Bitmap(GetScreenShot)
+        Dim shot As Image = GetScreenShot()
+        Dim bmp As New Bitmap(shot)
+        shot.Dispose()
         Me.Show()
         Dim Result As DialogResult
         Result = save.ShowDialog 'Get choice from user

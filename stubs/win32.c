@@ -11,12 +11,15 @@ typedef struct { unsigned width, height; int stride, format; void *scan0; void *
 int GdipCreateBitmapFromScan0(int, int, int, int, void *, void **);
 int GdipBitmapLockBits(void *, const GpRect *, unsigned, int, BitmapData *);
 int GdipBitmapUnlockBits(void *, BitmapData *);
+int GdipDisposeImage(void *);
 #define PixelFormat32bppARGB 0x26200A
 #define ImageLockModeWrite 2
 
 static Display *display;
 static struct { Drawable drawable; void *selected; } dcs[64];
 static int dcCount;
+/* DCs and bitmaps not yet freed, as GetGuiResources counts them. */
+static int objects;
 
 static Display *Open(void)
 {
@@ -25,10 +28,10 @@ static Display *Open(void)
     return display;
 }
 
-/* Form1 never releases a DC, and each one is used only within one capture, so slots are reused
-   in turn. */
+/* Each DC is used only within one capture, so slots are reused in turn. */
 static intptr_t NewDC(Drawable drawable)
 {
+    objects++;
     int slot = dcCount++ % 64;
     dcs[slot].drawable = drawable;
     dcs[slot].selected = NULL;
@@ -52,8 +55,21 @@ void *CreateCompatibleBitmap(intptr_t hDC, int width, int height)
 {
     void *bitmap = NULL;
     GdipCreateBitmapFromScan0(width, height, 0, PixelFormat32bppARGB, NULL, &bitmap);
+    objects++;
     return bitmap;
 }
+
+int ReleaseDC(Window hWnd, intptr_t hDC) { objects--; return 1; }
+
+int DeleteDC(intptr_t hDC) { objects--; return 1; }
+
+int DeleteObject(void *object)
+{
+    objects--;
+    return GdipDisposeImage(object) == 0;
+}
+
+unsigned GetGuiResources(void *process, unsigned flags) { return objects; }
 
 void *SelectObject(intptr_t hDC, void *object)
 {

@@ -10,6 +10,7 @@ Public Class Form1Tests
     Declare Function XInternAtom Lib "libX11.so.6" (ByVal display As IntPtr, ByVal name As String, ByVal onlyIfExists As Boolean) As Long
     Declare Function XSendEvent Lib "libX11.so.6" (ByVal display As IntPtr, ByVal window As Long, ByVal propagate As Boolean, ByVal mask As Long, ByVal e As Long()) As Integer
     Declare Function XCloseDisplay Lib "libX11.so.6" (ByVal display As IntPtr) As Integer
+    Declare Function GetGuiResources Lib "user32.dll" (ByVal process As IntPtr, ByVal flags As Integer) As Integer
 
     ''' <summary>
     ''' Starts the program and puts a red marker at 100,20 (50 by 30) for the captures to find.
@@ -101,7 +102,9 @@ Public Class Form1Tests
     <Fact>
     Sub EntireScreenIsSaved()
         Dim file = NewFile()
+        Dim gdiObjects = GetGuiResources(Process.GetCurrentProcess().Handle, 0)
         Answer(Click("Button2"), file, "Return")
+        Assert.Equal(gdiObjects, GetGuiResources(Process.GetCurrentProcess().Handle, 0))
         Using saved As New Bitmap(file)
             Assert.Equal(Screen.PrimaryScreen.Bounds.Size, saved.Size)
             Assert.True(IsRed(saved.GetPixel(125, 35)))
