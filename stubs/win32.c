@@ -1,6 +1,7 @@
-/* Stand-in for the parts of Windows' user32.dll and gdi32.dll that Form1 declares, working on
-   the X display that the program runs on. Bitmaps are libgdiplus GpBitmaps, which Mono's
-   Image.FromHbitmap takes. Device contexts are small numbers, as GetDeviceCaps wants 32 bits. */
+/* Stand-in for the parts of Windows' user32.dll and gdi32.dll that Form1 declares, and of
+   GetGuiResources for the tests, working on the X display that the program runs on. Bitmaps
+   are libgdiplus GpBitmaps, which Mono's Image.FromHbitmap takes. Device
+   contexts are small numbers, as GetDeviceCaps wants 32 bits. */
 #include <X11/Xlib.h>
 #include <X11/Xutil.h>
 #include <stdint.h>
