@@ -106,8 +106,8 @@ Public Class Form1
     ''' <summary>
     ''' Top-left corner of the current selection, shared by MouseMove and MouseUp.
     ''' </summary>
-    Dim cx As Integer
-    Dim d As Integer
+    Dim cropLeft As Integer
+    Dim cropTop As Integer
     'the function to take the screen shot
     Private Function GetScreenShot() As Image
         'Build the needed variables
@@ -201,10 +201,10 @@ Public Class Form1
 
             Dim g As Graphics
             Dim cropThis As Rectangle
-            ' cx and d are the top-left corner that the last MouseMove worked out, so MouseUp
-            ' depends on a move having happened during this drag.
-            cropThis.X = cx
-            cropThis.Y = d
+            ' cropLeft and cropTop are the top-left corner that the last MouseMove worked out, so
+            ' MouseUp depends on a move having happened during this drag.
+            cropThis.X = cropLeft
+            cropThis.Y = cropTop
 
             cropThis.Width = cropWidth
             cropThis.Height = cropHeight
@@ -239,39 +239,39 @@ Public Class Form1
             If PictureBox1.Image Is Nothing Then
             Else
                 If e.Button = MouseButtons.Left Then
-                    Dim nw As Integer
-                    Dim nh As Integer
+                    Dim cropRight As Integer
+                    Dim cropBottom As Integer
                     Dim t As Integer
                     ' Drawing through CreateGraphics is not kept, so the refresh clears the
                     ' previous rectangle before the new one is drawn.
                     PictureBox1.Refresh()
-                    nw = e.X
-                    nh = e.Y
-                    cx = cropX
-                    d = cropY
+                    cropRight = e.X
+                    cropBottom = e.Y
+                    cropLeft = cropX
+                    cropTop = cropY
                     ' Swap so that dragging up or left still gives a positive width and height,
-                    ' e.g. start (100,80), mouse at (40,120) gives cx=40, width 60, d=80, height
-                    ' 40.
-                    If nw < cx Then
-                        t = cx
-                        cx = nw
-                        nw = t
+                    ' e.g. start (100,80), mouse at (40,120) gives cropLeft=40, width 60, cropTop=80,
+                    ' height 40.
+                    If cropRight < cropLeft Then
+                        t = cropLeft
+                        cropLeft = cropRight
+                        cropRight = t
                     End If
-                    If nh < d Then
-                        t = d
-                        d = nh
-                        nh = t
+                    If cropBottom < cropTop Then
+                        t = cropTop
+                        cropTop = cropBottom
+                        cropBottom = t
                     End If
-                    If cx < 0 Then cx = 0
-                    If nw > PictureBox1.Width Then nw = PictureBox1.Width - 5
-                    If d < 0 Then d = 0
-                    If nh > PictureBox1.Height Then nh = PictureBox1.Height - 5
+                    If cropLeft < 0 Then cropLeft = 0
+                    If cropRight > PictureBox1.Width Then cropRight = PictureBox1.Width - 5
+                    If cropTop < 0 Then cropTop = 0
+                    If cropBottom > PictureBox1.Height Then cropBottom = PictureBox1.Height - 5
 
-                    cropWidth = nw - cx
-                    cropHeight = nh - d
+                    cropWidth = cropRight - cropLeft
+                    cropHeight = cropBottom - cropTop
 
                     Using g As Graphics = PictureBox1.CreateGraphics
-                        g.DrawRectangle(cropPen, cx, d, cropWidth, cropHeight)
+                        g.DrawRectangle(cropPen, cropLeft, cropTop, cropWidth, cropHeight)
                     End Using
 
                     GC.Collect()
